@@ -57,18 +57,17 @@ namespace kotor_tool
 					}
 				}
 			}
-			for (int i = 0; i < this.TriggerRegions.Length; i++)
+			return RegionItemAt(this.TriggerRegions, this.TriggerArr, x, y) ?? RegionItemAt(this.EncounterRegions, this.EncounterArr, x, y);
+		}
+
+		// The item whose region, kept at the same index as the item, holds (x, y); else null.
+		private static ModItem RegionItemAt(Region[] regions, ModItem[] items, int x, int y)
+		{
+			for (int i = 0; i < regions.Length; i++)
 			{
-				if (this.TriggerRegions[i].IsVisible(x, y))
+				if (regions[i].IsVisible(x, y))
 				{
-					return this.TriggerArr[i];
-				}
-			}
-			for (int i = 0; i < this.EncounterRegions.Length; i++)
-			{
-				if (this.EncounterRegions[i].IsVisible(x, y))
-				{
-					return this.EncounterArr[i];
+					return items[i];
 				}
 			}
 			return null;
