@@ -101,8 +101,7 @@ namespace kotor_tool
 				}
 			}
 			TimeSpan timeSpan = new TimeSpan(DateAndTime.Now.Ticks - ticks);
-			// TimeSpan.Milliseconds is only the 0 to 999 part, so a pass of 1.2 s logs 200.
-			Console.WriteLine("Creatures Drawing Time: " + Conversions.ToString(timeSpan.Milliseconds));
+			Console.WriteLine("Creatures Drawing Time: " + Conversions.ToString(timeSpan.TotalMilliseconds));
 			ticks = DateAndTime.Now.Ticks;
 
 			this.PlaceableArr = new kotor_tool.ModItem[this.GITfile.GetListItemCount("Placeable List") - 1 + 1];
@@ -148,7 +147,7 @@ namespace kotor_tool
 				}
 			}
 			timeSpan = new TimeSpan(DateAndTime.Now.Ticks - ticks);
-			Console.WriteLine("Placeables Drawing Time: " + Conversions.ToString(timeSpan.Milliseconds));
+			Console.WriteLine("Placeables Drawing Time: " + Conversions.ToString(timeSpan.TotalMilliseconds));
 
 			this.DoorArr = new kotor_tool.ModItem[this.GITfile.GetListItemCount("Door List") - 1 + 1];
 			upperBound = this.DoorArr.GetUpperBound(0);
@@ -434,8 +433,8 @@ namespace kotor_tool
 				float regionY = Conversions.ToSingle(this.GITfile.GetNodeValue("Encounter List(" + Conversions.ToString(i) + ").YPosition"));
 				float x = Convert.ToSingle(this.nudXmul.Value) * regionX - Convert.ToSingle(this.nudXoff.Value);
 				float y = Convert.ToSingle(this.nudYmul.Value) * regionY - Convert.ToSingle(this.nudYoff.Value);
-				float firstX = Convert.ToSingle(Convert.ToDecimal(Conversions.ToInteger(Operators.MultiplyObject(this.nudXmul.Value, Operators.AddObject(regionX, this.GITfile.GetNodeValue("Encounter List(" + Conversions.ToString(i) + ").Geometry(0).PointX"))))) - this.nudXoff.Value);
-				float firstY = this.invy(Convert.ToInt32(Convert.ToDecimal(Conversions.ToInteger(Operators.MultiplyObject(this.nudYmul.Value, Operators.AddObject(regionY, this.GITfile.GetNodeValue("Encounter List(" + Conversions.ToString(i) + ").Geometry(0).PointY"))))) - this.nudYoff.Value));
+				float firstX = Convert.ToSingle(Convert.ToDecimal(Conversions.ToInteger(Operators.MultiplyObject(this.nudXmul.Value, Operators.AddObject(regionX, this.GITfile.GetNodeValue("Encounter List(" + Conversions.ToString(i) + ").Geometry(0).X"))))) - this.nudXoff.Value);
+				float firstY = this.invy(Convert.ToInt32(Convert.ToDecimal(Conversions.ToInteger(Operators.MultiplyObject(this.nudYmul.Value, Operators.AddObject(regionY, this.GITfile.GetNodeValue("Encounter List(" + Conversions.ToString(i) + ").Geometry(0).Y"))))) - this.nudYoff.Value));
 				this.EncounterArr[i] = new ModItem((int)Math.Round((double)x), (int)Math.Round((double)y), regionX, regionY, Conversions.ToString(this.GITfile.GetNodeValue("Encounter List(" + Conversions.ToString(i) + ").TemplateResRef")), "Encounter List(" + Conversions.ToString(i) + ")");
 				this.EncounterArr[i].ItemType = 2040;
 				this.EncounterArr[i].GeometryList = new ArrayList();
@@ -451,8 +450,7 @@ namespace kotor_tool
 				int listItemCount2 = this.GITfile.GetListItemCount("Encounter List(" + Conversions.ToString(i) + ").Geometry") - 1;
 				for (int point = 1; point <= listItemCount2; point++)
 				{
-					// After the first vertex, encounter points are read from the fields X and Y,
-					// while vertex 0 is read from PointX and PointY.
+					// Encounter points, vertex 0 above included, are read from the fields X and Y.
 					worldX = Convert.ToSingle(Convert.ToDecimal(Conversions.ToInteger(Operators.MultiplyObject(this.nudXmul.Value, Operators.AddObject(regionX, this.GITfile.GetNodeValue("Encounter List(" + Conversions.ToString(i) + ").Geometry(" + Conversions.ToString(point) + ").X"))))) - this.nudXoff.Value);
 					worldY = this.invy(Convert.ToInt32(Convert.ToDecimal(Conversions.ToInteger(Operators.MultiplyObject(this.nudYmul.Value, Operators.AddObject(regionY, this.GITfile.GetNodeValue("Encounter List(" + Conversions.ToString(i) + ").Geometry(" + Conversions.ToString(point) + ").Y"))))) - this.nudYoff.Value));
 					try
@@ -470,7 +468,7 @@ namespace kotor_tool
 				this.EncounterRegions[i] = this.DrawRegionPoints(graphics, this.EncounterArr[i].GeometryList, Color.Teal, true);
 			}
 			timeSpan = new TimeSpan(DateAndTime.Now.Ticks - ticks);
-			Console.WriteLine("Drawing Time: " + Conversions.ToString(timeSpan.Milliseconds));
+			Console.WriteLine("Drawing Time: " + Conversions.ToString(timeSpan.TotalMilliseconds));
 		}
 	}
 }

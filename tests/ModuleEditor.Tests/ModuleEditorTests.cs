@@ -2,6 +2,7 @@ using System;
 using System.Drawing;
 using System.IO;
 using System.Reflection;
+using System.Text;
 using System.Windows.Forms;
 using kotor_tool;
 using Xunit;
@@ -104,6 +105,26 @@ public class ModuleEditorTests
 			Assert.Equal(Color.Cyan.ToArgb(), editor.bmp.GetPixel(445, 289).ToArgb());
 			Click(editor, 60, 380);
 			Assert.True(editor.EncounterArr[0].IsEqual(editor.IndicatedModItem));
+		}
+	}
+
+	[Fact]
+	public void AnEncounterOutlineAndMarkStartAtItsFirstVertex()
+	{
+		// a.git with the X of the encounter's vertex 0, the first X field that holds 0, set to 4.
+		byte[] git = File.ReadAllBytes(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "a.git"));
+		int label = 0;
+		while (Encoding.ASCII.GetString(git, BitConverter.ToInt32(git, 24) + label * 16, 16).TrimEnd('\0') != "X") label++;
+		int field = BitConverter.ToInt32(git, 16);
+		while (BitConverter.ToInt32(git, field + 4) != label || BitConverter.ToSingle(git, field + 8) != 0f) field += 12;
+		BitConverter.GetBytes(4f).CopyTo(git, field + 8);
+		using (frmModule_Editor editor = new frmModule_Editor(new GFF(git)))
+		{
+			editor.Show();
+			Assert.Equal(new Point(90, 389), (Point)editor.EncounterArr[0].GeometryList[0]);
+			Click(editor, 100, 370);
+			Assert.True(editor.EncounterArr[0].IsEqual(editor.IndicatedModItem));
+			Assert.Equal(Color.Cyan.ToArgb(), editor.bmp.GetPixel(85, 384).ToArgb());
 		}
 	}
 }
