@@ -9,10 +9,16 @@ using Xunit;
 
 public class ModuleEditorTests
 {
-	// The editor on a sample GIT, shown as the program shows it: its Load draws the map.
-	private static frmModule_Editor Open(string sample)
+	// The bytes of a sample GIT.
+	private static byte[] Sample(string name)
 	{
-		frmModule_Editor editor = new frmModule_Editor(new GFF(File.ReadAllBytes(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, sample))));
+		return File.ReadAllBytes(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, name));
+	}
+
+	// The editor on a GIT file, shown as the program shows it: its Load draws the map.
+	private static frmModule_Editor Open(byte[] git)
+	{
+		frmModule_Editor editor = new frmModule_Editor(new GFF(git));
 		editor.Show();
 		return editor;
 	}
@@ -32,7 +38,7 @@ public class ModuleEditorTests
 	[Fact]
 	public void DrawsEveryKindOfItemInItsColour()
 	{
-		using (frmModule_Editor editor = Open("a.git"))
+		using (frmModule_Editor editor = Open(Sample("a.git")))
 		{
 			Assert.Equal(new[] { 2, 2, 1, 1, 2, 1, 2, 1, 1 }, new[] { editor.CreatureArr.Length, editor.PlaceableArr.Length, editor.DoorArr.Length, editor.SoundArr.Length, editor.WaypointArr.Length, editor.MerchantArr.Length, editor.CameraArr.Length, editor.TriggerArr.Length, editor.EncounterArr.Length });
 			Assert.Equal(Color.HotPink.ToArgb(), At(editor, 10f, 10f));
@@ -51,7 +57,7 @@ public class ModuleEditorTests
 	[Fact]
 	public void AnItemFarOutsideAndEmptyOrMissingListsLeaveTheRest()
 	{
-		using (frmModule_Editor editor = Open("b.git"))
+		using (frmModule_Editor editor = Open(Sample("b.git")))
 		{
 			Assert.Equal(3, editor.CreatureArr.Length);
 			Assert.Equal(Color.HotPink.ToArgb(), At(editor, 45f, 45f));
@@ -66,7 +72,7 @@ public class ModuleEditorTests
 	[Fact]
 	public void EachBoxRedrawsTheMap()
 	{
-		using (frmModule_Editor editor = Open("a.git"))
+		using (frmModule_Editor editor = Open(Sample("a.git")))
 		{
 			editor.nudXmul.Value = 5m;
 			Assert.Equal(50, editor.CreatureArr[0].X);
@@ -84,7 +90,7 @@ public class ModuleEditorTests
 	[Fact]
 	public void AClickSelectsThePointItemThereAndEmptyGroundSelectsNothing()
 	{
-		using (frmModule_Editor editor = Open("a.git"))
+		using (frmModule_Editor editor = Open(Sample("a.git")))
 		{
 			Click(editor, 102, 537);
 			Assert.True(editor.CreatureArr[0].IsEqual(editor.IndicatedModItem));
@@ -98,7 +104,7 @@ public class ModuleEditorTests
 	[Fact]
 	public void AClickInsideARegionSelectsItsTriggerOrEncounter()
 	{
-		using (frmModule_Editor editor = Open("a.git"))
+		using (frmModule_Editor editor = Open(Sample("a.git")))
 		{
 			Click(editor, 420, 320);
 			Assert.True(editor.TriggerArr[0].IsEqual(editor.IndicatedModItem));
@@ -112,15 +118,14 @@ public class ModuleEditorTests
 	public void AnEncounterOutlineAndMarkStartAtItsFirstVertex()
 	{
 		// a.git with the X of the encounter's vertex 0, the first X field that holds 0, set to 4.
-		byte[] git = File.ReadAllBytes(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "a.git"));
+		byte[] git = Sample("a.git");
 		int label = 0;
 		while (Encoding.ASCII.GetString(git, BitConverter.ToInt32(git, 24) + label * 16, 16).TrimEnd('\0') != "X") label++;
 		int field = BitConverter.ToInt32(git, 16);
 		while (BitConverter.ToInt32(git, field + 4) != label || BitConverter.ToSingle(git, field + 8) != 0f) field += 12;
 		BitConverter.GetBytes(4f).CopyTo(git, field + 8);
-		using (frmModule_Editor editor = new frmModule_Editor(new GFF(git)))
+		using (frmModule_Editor editor = Open(git))
 		{
-			editor.Show();
 			Assert.Equal(new Point(90, 389), (Point)editor.EncounterArr[0].GeometryList[0]);
 			Click(editor, 100, 370);
 			Assert.True(editor.EncounterArr[0].IsEqual(editor.IndicatedModItem));
