@@ -15,7 +15,7 @@ namespace kotor_tool
 		{
 			// The length is the item count, so an empty list gives a zero-length array and the
 			// loop below never runs; the other lists follow the same rule.
-			this.CreatureArr = new kotor_tool.ModItem[this.GITfile.GetListItemCount("Creature List") - 1 + 1];
+			this.CreatureArr = new ModItem[this.GITfile.GetListItemCount("Creature List")];
 			int upperBound = this.CreatureArr.GetUpperBound(0);
 			int i;
 			int count;
@@ -104,7 +104,7 @@ namespace kotor_tool
 			Console.WriteLine("Creatures Drawing Time: " + Conversions.ToString(timeSpan.TotalMilliseconds));
 			ticks = DateAndTime.Now.Ticks;
 
-			this.PlaceableArr = new kotor_tool.ModItem[this.GITfile.GetListItemCount("Placeable List") - 1 + 1];
+			this.PlaceableArr = new ModItem[this.GITfile.GetListItemCount("Placeable List")];
 			upperBound = this.PlaceableArr.GetUpperBound(0);
 			for (i = 0; i <= upperBound; i++)
 			{
@@ -149,7 +149,7 @@ namespace kotor_tool
 			timeSpan = new TimeSpan(DateAndTime.Now.Ticks - ticks);
 			Console.WriteLine("Placeables Drawing Time: " + Conversions.ToString(timeSpan.TotalMilliseconds));
 
-			this.DoorArr = new kotor_tool.ModItem[this.GITfile.GetListItemCount("Door List") - 1 + 1];
+			this.DoorArr = new ModItem[this.GITfile.GetListItemCount("Door List")];
 			upperBound = this.DoorArr.GetUpperBound(0);
 			for (i = 0; i <= upperBound; i++)
 			{
@@ -182,7 +182,7 @@ namespace kotor_tool
 				}
 			}
 
-			this.SoundArr = new kotor_tool.ModItem[this.GITfile.GetListItemCount("SoundList") - 1 + 1];
+			this.SoundArr = new ModItem[this.GITfile.GetListItemCount("SoundList")];
 			upperBound = this.SoundArr.GetUpperBound(0);
 			for (i = 0; i <= upperBound; i++)
 			{
@@ -211,7 +211,7 @@ namespace kotor_tool
 				}
 			}
 
-			this.WaypointArr = new kotor_tool.ModItem[this.GITfile.GetListItemCount("WaypointList") - 1 + 1];
+			this.WaypointArr = new ModItem[this.GITfile.GetListItemCount("WaypointList")];
 			upperBound = this.WaypointArr.GetUpperBound(0);
 			for (i = 0; i <= upperBound; i++)
 			{
@@ -273,7 +273,7 @@ namespace kotor_tool
 				}
 			}
 
-			this.MerchantArr = new kotor_tool.ModItem[this.GITfile.GetListItemCount("StoreList") - 1 + 1];
+			this.MerchantArr = new ModItem[this.GITfile.GetListItemCount("StoreList")];
 			upperBound = this.MerchantArr.GetUpperBound(0);
 			for (i = 0; i <= upperBound; i++)
 			{
@@ -327,12 +327,12 @@ namespace kotor_tool
 			}
 
 			count = this.GITfile.GetListItemCount("CameraList");
-			this.CameraArr = new kotor_tool.ModItem[count - 1 + 1];
+			this.CameraArr = new ModItem[count];
 			for (i = 0; i <= count - 1; i++)
 			{
 				// The camera position is one struct node, not separate X and Y fields; f1 and f2
 				// are used as x and y. No position accessors are set for cameras.
-				kotor_tool.GFFType17 position = (kotor_tool.GFFType17)this.GITfile.GetNodeValue("CameraList(" + Conversions.ToString(i) + ").Position");
+				GFFType17 position = (GFFType17)this.GITfile.GetNodeValue("CameraList(" + Conversions.ToString(i) + ").Position");
 				worldX = position.f1;
 				worldY = position.f2;
 				positionX = Convert.ToInt32(Convert.ToDecimal((int)Math.Round((double)(Convert.ToSingle(this.nudXmul.Value) * worldX))) - this.nudXoff.Value);
@@ -360,8 +360,8 @@ namespace kotor_tool
 			Graphics graphics = Graphics.FromImage(this.pbox.Image);
 
 			count = this.GITfile.GetListItemCount("TriggerList");
-			this.TriggerRegions = new Region[count - 1 + 1];
-			this.TriggerArr = new kotor_tool.ModItem[count - 1 + 1];
+			this.TriggerRegions = new Region[count];
+			this.TriggerArr = new ModItem[count];
 			for (i = 0; i <= count - 1; i++)
 			{
 				float regionX = Conversions.ToSingle(this.GITfile.GetNodeValue("TriggerList(" + Conversions.ToString(i) + ").XPosition"));
@@ -425,8 +425,8 @@ namespace kotor_tool
 			}
 
 			count = this.GITfile.GetListItemCount("Encounter List");
-			this.EncounterRegions = new Region[count - 1 + 1];
-			this.EncounterArr = new kotor_tool.ModItem[count - 1 + 1];
+			this.EncounterRegions = new Region[count];
+			this.EncounterArr = new ModItem[count];
 			for (i = 0; i <= count - 1; i++)
 			{
 				float regionX = Conversions.ToSingle(this.GITfile.GetNodeValue("Encounter List(" + Conversions.ToString(i) + ").XPosition"));
