@@ -379,9 +379,7 @@ namespace kotor_tool
 				this.TriggerArr[i] = new ModItem((int)Math.Round((double)x), (int)Math.Round((double)y), regionX, regionY, Conversions.ToString(this.GITfile.GetNodeValue("TriggerList(" + Conversions.ToString(i) + ").TemplateResRef")), "TriggerList(" + Conversions.ToString(i) + ")");
 				this.TriggerArr[i].ItemType = 2032;
 				this.TriggerArr[i].GeometryList = new ArrayList();
-				ArrayList geometryList = this.TriggerArr[i].GeometryList;
-				Point value = new Point((int)Math.Round((double)firstX), (int)Math.Round((double)firstY));
-				geometryList.Add(value);
+				this.TriggerArr[i].GeometryList.Add(new Point((int)Math.Round((double)firstX), (int)Math.Round((double)firstY)));
 				// This is the index of the last vertex. Vertex 0 was added above, so the loop
 				// starts at 1.
 				int listItemCount = this.GITfile.GetListItemCount("TriggerList(" + Conversions.ToString(i) + ").Geometry") - 1;
@@ -438,9 +436,7 @@ namespace kotor_tool
 				this.EncounterArr[i] = new ModItem((int)Math.Round((double)x), (int)Math.Round((double)y), regionX, regionY, Conversions.ToString(this.GITfile.GetNodeValue("Encounter List(" + Conversions.ToString(i) + ").TemplateResRef")), "Encounter List(" + Conversions.ToString(i) + ")");
 				this.EncounterArr[i].ItemType = 2040;
 				this.EncounterArr[i].GeometryList = new ArrayList();
-				ArrayList geometryList2 = this.EncounterArr[i].GeometryList;
-				Point value = new Point((int)Math.Round((double)firstX), (int)Math.Round((double)firstY));
-				geometryList2.Add(value);
+				this.EncounterArr[i].GeometryList.Add(new Point((int)Math.Round((double)firstX), (int)Math.Round((double)firstY)));
 				// Unlike a trigger, a selected encounter is highlighted at its first vertex and
 				// not at the mean of its vertices.
 				if (this.EncounterArr[i].IsEqual(this.IndicatedModItem))
