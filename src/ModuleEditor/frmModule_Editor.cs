@@ -382,8 +382,8 @@ namespace kotor_tool
 				this.TriggerArr[i].GeometryList.Add(new Point((int)Math.Round((double)firstX), (int)Math.Round((double)firstY)));
 				// This is the index of the last vertex. Vertex 0 was added above, so the loop
 				// starts at 1.
-				int listItemCount = this.GITfile.GetListItemCount("TriggerList(" + Conversions.ToString(i) + ").Geometry") - 1;
-				for (int point = 1; point <= listItemCount; point++)
+				int lastPoint = this.GITfile.GetListItemCount("TriggerList(" + Conversions.ToString(i) + ").Geometry") - 1;
+				for (int point = 1; point <= lastPoint; point++)
 				{
 					worldX = Convert.ToSingle(Convert.ToDecimal(Conversions.ToInteger(Operators.MultiplyObject(this.nudXmul.Value, Operators.AddObject(regionX, this.GITfile.GetNodeValue("TriggerList(" + Conversions.ToString(i) + ").Geometry(" + Conversions.ToString(point) + ").PointX"))))) - this.nudXoff.Value);
 					worldY = this.invy(Convert.ToInt32(Convert.ToDecimal(Conversions.ToInteger(Operators.MultiplyObject(this.nudYmul.Value, Operators.AddObject(regionY, this.GITfile.GetNodeValue("TriggerList(" + Conversions.ToString(i) + ").Geometry(" + Conversions.ToString(point) + ").PointY"))))) - this.nudYoff.Value));
@@ -405,16 +405,16 @@ namespace kotor_tool
 				{
 					worldX = 0f;
 					worldY = 0f;
-					for (int point = 0; point <= listItemCount; point++)
+					for (int point = 0; point <= lastPoint; point++)
 					{
 						// The list is a plain ArrayList, so X and Y are read from each boxed Point
 						// by late binding.
 						worldX = Conversions.ToSingle(Operators.AddObject(worldX, NewLateBinding.LateGet(this.TriggerArr[i].GeometryList[point], null, "X", new object[0], null, null, null)));
 						worldY = Conversions.ToSingle(Operators.AddObject(worldY, NewLateBinding.LateGet(this.TriggerArr[i].GeometryList[point], null, "Y", new object[0], null, null, null)));
 					}
-					// listItemCount + 1 is the number of vertices, counting vertex 0.
-					worldX = (int)Math.Round((double)(worldX / (listItemCount + 1)));
-					worldY = (int)Math.Round((double)(worldY / (listItemCount + 1)));
+					// lastPoint + 1 is the number of vertices, counting vertex 0.
+					worldX = (int)Math.Round((double)(worldX / (lastPoint + 1)));
+					worldY = (int)Math.Round((double)(worldY / (lastPoint + 1)));
 					this.IndicateModItem(Graphics.FromImage((Image)this.bmp), (int)Math.Round((double)worldX), (int)Math.Round((double)worldY));
 				}
 				// The region returned for each trigger is stored at the same index as its ModItem,
@@ -443,8 +443,8 @@ namespace kotor_tool
 				{
 					this.IndicateModItem(Graphics.FromImage((Image)this.bmp), (int)Math.Round((double)firstX), (int)Math.Round((double)firstY));
 				}
-				int listItemCount2 = this.GITfile.GetListItemCount("Encounter List(" + Conversions.ToString(i) + ").Geometry") - 1;
-				for (int point = 1; point <= listItemCount2; point++)
+				int lastPoint = this.GITfile.GetListItemCount("Encounter List(" + Conversions.ToString(i) + ").Geometry") - 1;
+				for (int point = 1; point <= lastPoint; point++)
 				{
 					// Encounter points, vertex 0 above included, are read from the fields X and Y.
 					worldX = Convert.ToSingle(Convert.ToDecimal(Conversions.ToInteger(Operators.MultiplyObject(this.nudXmul.Value, Operators.AddObject(regionX, this.GITfile.GetNodeValue("Encounter List(" + Conversions.ToString(i) + ").Geometry(" + Conversions.ToString(point) + ").X"))))) - this.nudXoff.Value);
