@@ -171,7 +171,7 @@ namespace kotor_tool
 					// The door's bearing is turned a quarter turn (pi/2) before the same line
 					// formula used for placeables. A bearing of 0 then gives cos 0 in x and sin 1
 					// in y, so the line runs straight down by nudYmul pixels.
-					worldX = Conversions.ToSingle(Operators.AddObject(this.GITfile.GetNodeValue("Door List(" + Conversions.ToString(i) + ").Bearing"), 1.5707963267948966));
+					worldX = Conversions.ToSingle(Operators.AddObject(this.GITfile.GetNodeValue("Door List(" + Conversions.ToString(i) + ").Bearing"), Math.PI / 2));
 					Graphics.FromImage((Image)this.bmp).DrawLine(new Pen(Color.White, 1f), positionX, positionY, positionX - (int)Math.Round(Math.Cos((double)worldX) * Convert.ToDouble(this.nudXmul.Value)), positionY + (int)Math.Round(Math.Sin((double)worldX) * Convert.ToDouble(this.nudYmul.Value)));
 					this.Draw3x3Box(this.bmp, positionX, positionY, Color.Yellow);
 				}
