@@ -6,7 +6,7 @@ Public Class TGAWriter
     Public _data(10) As Byte
 
     Sub New(ByVal data As Byte())
-        ReDim _data((data.Length - 129))
+        ReDim _data(data.Length - 129)
         ' Input shorter than the 128-byte header throws here.
         Array.Copy(data, 128, _data, 0, data.Length - 128)
     End Sub
