@@ -26,7 +26,7 @@ public class ModuleEditorTests
 	// The pixel of the map at world (x, y), with the boxes at scale 10 and offset 0.
 	private static int At(frmModule_Editor editor, float x, float y)
 	{
-		return editor.bmp.GetPixel((int)Math.Round(x * 10), editor.bmp.Height - 1 - (int)Math.Round(y * 10)).ToArgb();
+		return editor.bmp.GetPixel((int)Math.Round(x * 10), editor.invy((int)Math.Round(y * 10))).ToArgb();
 	}
 
 	// A click on the picture box, raised as the control raises it.
