@@ -1,5 +1,3 @@
-using System;
-using System.IO;
 using kotor_tool;
 using Xunit;
 
@@ -7,7 +5,7 @@ public class GFFTests
 {
 	private static GFF Sample(string name)
 	{
-		return new GFF(File.ReadAllBytes(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, name)));
+		return new GFF(ModuleEditorTests.Sample(name));
 	}
 
 	[Fact]

@@ -10,7 +10,7 @@ using Xunit;
 public class ModuleEditorTests
 {
 	// The bytes of a sample GIT.
-	private static byte[] Sample(string name)
+	internal static byte[] Sample(string name)
 	{
 		return File.ReadAllBytes(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, name));
 	}
